@@ -748,7 +748,7 @@ Public Class cUtilWS
             Mensaje = String.Empty
 
             Dim newfase As cCatalogProcesoFase = _Apunte.cProceso.sAvanzarProceso_(aCom, aIdAgenda, aIdBifurcacion, aRespuesta, ValidarBifurcacion, ValidarFormulario, ValidarRespuesta, EjecutarAccion, ValidaQueelusuarioTengaControlDeLaFase _
-                                                                                   , Mensaje, aCom.GetPhysycalTmpPath)
+                                                                                   , Mensaje, aCom.GetPhysycalTmpPath, formContent)
 
 
             If newfase Is Nothing Or cUtilCadena.IsNotNull(Mensaje) Then
