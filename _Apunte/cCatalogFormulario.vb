@@ -44,7 +44,10 @@ Public Class cCatalogFormulario
     Public Function CargarDatosDelformularioXId(ByVal aIdRegistro As String, ByVal ConHijos As Boolean, ByVal ConHistorico As Boolean, ByVal SoloLectura As Boolean) As Boolean
         IdRegistroDatos = aIdRegistro
         For Each D As cDatoProceso In DatosFormulario
-            D.ObjValor = LeerValor(D.fColumnName, "Valor")
+            D.ObjValor = Nothing
+        Next
+        For Each R As DataRow In aCom.BaseDatos.GetDataTable("SELECT Campo, Valor FROM formulario_valores WHERE IdRegistro = ? AND IdFormulario = ?", aIdRegistro, IdFormulario).Rows
+            If DatosFormulario.Contains(R("Campo")) Then DatosFormulario(R("Campo")).ObjValor = R("Valor")
         Next
         EstadoDecarga = 2
         Return True

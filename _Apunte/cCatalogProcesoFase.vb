@@ -5,7 +5,6 @@ Public Class cCatalogProcesoFase
     Public Nombre As String
     Public EsFinal As Boolean
     Public FormularioXParaLaFaseEnSoloLectura As Boolean
-    Public Tipo As Integer
 
     Public Sub New(ByVal aComunArea As cComunArea)
         MyBase.New(aComunArea)
@@ -17,7 +16,6 @@ Public Class cCatalogProcesoFase
         Nombre = T.Rows(0)("Nombre").ToString
         EsFinal = CBool(T.Rows(0)("EsFinal"))
         FormularioXParaLaFaseEnSoloLectura = CBool(T.Rows(0)("SoloLectura"))
-        Tipo = T.Rows(0)("Tipo")
         Return True
     End Function
     ''' <summary>Las fases destino de las bifurcaciones visibles de esta fase, por su IdFase</summary>

@@ -13,8 +13,9 @@ Public Class cLogin
     Public Function ValidarLogin_XDNI(ByVal aDNI As String, ByVal aPassword As String, ByVal Desde As String, ByVal Adicional As String, ByVal Lugar As String _
                                       , Optional ByVal aIP As String = Nothing, Optional ByVal aNavegador As String = Nothing _
                                       , Optional ByRef Mensaje As String = Nothing, Optional ByVal TipoAutenticacion As String = Nothing) As Boolean
-        Dim C As Collection = cEmpleado.EmpleadosXVariosCriteriosDeBusqueda(aCom, aDNI, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        If cUtilCadena.IsNull(aDNI) OrElse C.Count = 0 OrElse C(1).Password <> aPassword Then
+        Dim C As Collection = If(cUtilCadena.IsNull(aDNI), New Collection _
+                                 , cEmpleado.EmpleadosXVariosCriteriosDeBusqueda(aCom, aDNI, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing))
+        If C.Count = 0 OrElse C(1).Password <> aPassword Then
             Mensaje = aCom.GetWord("¬Usuario o contraseña incorrectos")
             Return False
         End If

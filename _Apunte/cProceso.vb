@@ -114,7 +114,7 @@ Public Class cProceso
             Mensaje = aCom.GetWord("¬(Ws) El usuario no tiene el control del proceso")
             Return Nothing
         End If
-        Dim F As cCatalogFormulario = Ag.Proceso.Formulario
+        Dim F As cCatalogFormulario = If(formContent IsNot Nothing OrElse ValidarFormulario, Ag.Proceso.Formulario, Nothing)
         If F IsNot Nothing Then
             F.CargarDatosDelformularioXId(aIdAgenda, False, False, False)
             If formContent IsNot Nothing AndAlso Not (F.CargarDatosDelformularioXSerializedJSONContent__(formContent, , Mensaje) _
