@@ -343,6 +343,8 @@ Public Class cUtilWS
             If aDato.ToString <> FileName Then
                 aDato.ObjValor = FileName
                 saveSql_ = F.SaveASimpleValue(aDato.fColumnName)
+            Else
+                saveSql_ = True
             End If
 
 
@@ -508,6 +510,7 @@ Public Class cUtilWS
 
                 If Ag.Proceso.ContratosFaseActual.Contains(aCom.MiContratoId.ToString) Then
                     EnEdicion = True
+                    BP = 1
                 End If
 
                 F = Ag.Proceso.Formulario
@@ -662,7 +665,7 @@ Public Class cUtilWS
     ''' <remarks></remarks>
     Protected Shared Sub pAuxActualizarFechaYNotificar(ByVal A As _Apunte.cAgenda, ByVal ActualizarFecha As Boolean, ByVal Notificar As Integer)
         If ActualizarFecha Then A.Actualizar_FechaDeActualizacion()
-        If Notificar > 0 Then A.CambiarANoVistoRestoDeParticipantes(True, Notificar >= 2, Notificar = 1)
+        If Notificar > 0 AndAlso Notificar < 3 Then A.CambiarANoVistoRestoDeParticipantes(True, Notificar >= 2, Notificar = 1)
 
     End Sub
 #End Region
@@ -842,6 +845,7 @@ Public Class cUtilWS
             End If
 
             If Not Ag.Proceso.AniadirDelegadoControlDelProceso(aCom.MiContratoId, Em.IDContrato, m) Then
+                Mensaje = m
                 Return False
             End If
             pAuxActualizarFechaYNotificar(Ag, True, Notificar)
@@ -880,7 +884,7 @@ Public Class cUtilWS
             Dim Ag As cAgenda = pGetAgenda(aCom, aIdProceso, Mensaje)
             If Ag Is Nothing Then Return False
 
-            Return Ag.AddRespuesta(aRespuesta, Notificar >= 2, Notificar >= 1)
+            Return Ag.AddRespuesta(aRespuesta, Notificar = 2, Notificar = 1 OrElse Notificar = 2)
 
 
         Catch ex As Exception

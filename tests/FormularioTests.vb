@@ -21,6 +21,9 @@ Public Class FormularioTests
         Dim Nombre As String = Nothing
         Assert.Equal(Bytes, cUtilWS.pGetFile_FromForm(aCom, "Gasto", Id, "0", "justificante", Nombre, Mensaje))
         Assert.Equal("billete.pdf", Nombre)
+        Dim Otro() As Byte = {7, 8}
+        Assert.True(cUtilWS.pSetFile_FromForm(aCom, "Gasto", Id, "0", "Justificante", "billete.pdf", Otro, Mensaje), Mensaje)
+        Assert.Equal(Otro, cUtilWS.pGetFile_FromForm(aCom, "Gasto", Id, "0", "justificante", Nombre, Mensaje))
         Assert.True(cUtilWS.pDropFile_FromForm(aCom, "Gasto", Id, "0", "justificante", Mensaje))
         Nombre = Nothing
         Assert.Null(cUtilWS.pGetFile_FromForm(aCom, "Gasto", Id, "0", "justificante", Nombre, Mensaje))

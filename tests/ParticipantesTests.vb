@@ -17,6 +17,8 @@ Public Class ParticipantesTests
         Assert.Contains("Ya es participante", Mensaje)
         Assert.False(cUtilWS.pNuevoParticipanteNotificado(aCom, Id, "4040", eModoAgenda.Delegado, 2, Mensaje))
         Assert.Contains("No existe", Mensaje)
+        Assert.True(cUtilWS.pNuevoParticipanteNotificado(Sesion("22222222B", "luis123"), Id, "1003", eModoAgenda.NotificacionSinComentarios, 3, Mensaje), Mensaje)
+        Assert.True(cUtilWS.pGetAgenda(aCom, Id, Mensaje).Participantes("1001").Visto)
     End Sub
     <Fact>
     Public Sub ElDelegadoTomaElControlYQuienDelegaLoPierde()
@@ -33,6 +35,8 @@ Public Class ParticipantesTests
         Assert.True(cUtilWS.pNuevaRespuesta(aCom, Id, "Pendiente", 2, Mensaje))
         Assert.True(cUtilWS.pNuevaRespuesta(aCom, Id, "Aceptada", 1, Mensaje))
         Assert.Equal("Aceptada", cUtilWS.pGetAgenda(aCom, Id, Mensaje).Respuesta)
+        Assert.True(cUtilWS.pNuevaRespuesta(Sesion("22222222B", "luis123"), Id, "Vista", 3, Mensaje))
+        Assert.True(cUtilWS.pGetAgenda(aCom, Id, Mensaje).Participantes("1001").Visto)
     End Sub
     <Fact>
     Public Sub ElBuscadorDeProcesosFiltraPorCadaCriterio()

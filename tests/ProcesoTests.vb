@@ -38,7 +38,9 @@ Public Class ProcesoTests
         Dim Id As String = NuevoProceso()
         Assert.Equal(1, cUtilWS.pAvanzarProceso(aCom, Id, "2", "", True, True, False, False, True, Valores("motivo", "Mudanza"), Mensaje).IdFase)
         Assert.Equal(1, cUtilWS.pGetAgenda(aCom, Id, Mensaje).IdFase)
-        Assert.Equal("Mudanza", cUtilWS.pProceso_FormularioActual(aCom, Id, Mensaje).DatosFormulario("motivo").ToString)
+        Dim F As cCatalogFormulario = cUtilWS.pProceso_FormularioActual(aCom, Id, Mensaje)
+        Assert.Equal("Mudanza", F.DatosFormulario("motivo").ToString)
+        Assert.False(F.Formulario_Renderizado_En_Solo_Lectura)
     End Sub
     <Fact>
     Public Sub UnIdNoNumericoODesconocidoNoEsValido()
