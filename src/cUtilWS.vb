@@ -826,7 +826,6 @@ Public Class cUtilWS
                                                 , ByVal Notificar As Integer _
                                                 , ByRef Mensaje As String _
                                                 ) As Boolean
-        Dim m As String = String.Empty
         '''try to delegate the process for the current user 
         Try
             Dim Ag As cAgenda = pGetAgenda(aCom, aIdProceso, Mensaje)
@@ -844,8 +843,7 @@ Public Class cUtilWS
                 Return False
             End If
 
-            If Not Ag.Proceso.AniadirDelegadoControlDelProceso(aCom.MiContratoId, Em.IDContrato, m) Then
-                Mensaje = m
+            If Not Ag.Proceso.AniadirDelegadoControlDelProceso(aCom.MiContratoId, Em.IDContrato, Mensaje) Then
                 Return False
             End If
             pAuxActualizarFechaYNotificar(Ag, True, Notificar)
